@@ -421,6 +421,51 @@ Public Class frmMain
         End If
     End Sub
 
+    ''' <summary>
+    ''' Adds one row and its CBmp. bPsd is False for a PNG, whose full size then grows the document;
+    ''' a PSD has already sized it from its header. A group's opening or closing row has no image.
+    ''' </summary>
+    Private Sub SetImageFile(ByVal bPsd As Boolean, ByVal bmp As Bitmap, ByVal fname As String, ByVal Source As String, _
+    ByVal Stype As eSetType, ByVal Level As Integer, ByVal Layer As String, ByVal Blend As String, _
+    ByVal Opacity As Single, ByVal bVisible As Boolean, ByVal X As Integer, ByVal Y As Integer)
+        Dim pic As New CBmp
+        Dim sLevel As String = Level.ToString
+        Dim GridType As String = "-"
+
+        If Stype = eSetType.none Then
+            If bmp Is Nothing Then Return
+            If chkTrim.Checked Then
+                pic.TrimRect = GetMinRect(bmp, numLimit.Value)
+                ' No pixel above the limit leaves minX at Integer.MaxValue.
+                If pic.TrimRect.X = Integer.MaxValue Then Return
+                pic.Image = TrimBitmap(bmp, pic.TrimRect)
+            Else
+                pic.TrimRect = New Rectangle(0, 0, bmp.Width, bmp.Height)
+                pic.Image = bmp
+            End If
+            pic.TrimRect.Offset(X, Y)
+            If bPsd = False Then pic.SrcSize = bmp.Size
+        ElseIf Stype = eSetType.setin Then
+            sLevel &= ">"
+            GridType = "Group"
+        Else
+            sLevel &= "<"
+        End If
+
+        SerialNum += 1
+        pic.key = SerialNum.ToString
+        pic.File = fname
+        pic.SetType = Stype
+        pic.Level = Level
+        pic.Layer = Layer
+        pic.Blend = Blend
+        pic.Opacity = Opacity
+        Pics.Add(pic.key, pic)
+
+        tbl.Rows.Add(pic.key, bVisible, GridType, SerialNum, fname, sLevel, Layer, Blend, Opacity, _
+            pic.TrimRect.X, pic.TrimRect.Y, pic.TrimRect.Width, pic.TrimRect.Height, Source, 0, 0)
+    End Sub
+
     Private Function SerchGridKey(ByVal key As String) As DataGridViewRow
         Dim r As DataGridViewRow
         For Each r In dgvPics.Rows
@@ -607,13 +652,13 @@ Public Class frmMain
             key = CType(r.Cells(0).Value, String)
             If (Pics.ContainsKey(key) = False) Then Continue For
             Dim bmp As CBmp = CType(Pics.Item(key), CBmp)
-            bmp.Image.Dispose()
+            If bmp.Image IsNot Nothing Then bmp.Image.Dispose()
             bmp = Nothing
             Pics.Remove(key)
         Next
 
         For Each r As DataGridViewRow In Me.dgvPics.SelectedRows
-            dgvPics.Rows.Remove(r)
+            CType(r.DataBoundItem, DataRowView).Delete()
         Next
 
         ViewChange()
@@ -672,7 +717,7 @@ Public Class frmMain
                 End If
             Next
         Next
-        Return Rectangle.FromLTRB(minX, minY, maxX, maxY)
+        Return Rectangle.FromLTRB(minX, minY, maxX + 1, maxY + 1)
     End Function
 
     ''' <summary>
