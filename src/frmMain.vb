@@ -615,7 +615,11 @@ Public Class frmMain
             ' With Offset off or nothing selected, only visible layers are drawn, at their own
             ' opacity. Otherwise selected rows also get a blue outline, even when hidden.
             If chkSelected.Checked = False Or Me.dgvPics.SelectedRows.Count = 0 Then
-                If bVisible = False Then Continue For
+                If bVisible = False Then
+                    imv.Dispose()
+                    im.Dispose()
+                    Continue For
+                End If
                 ' The source rectangle starts at 0,0 with TrimRect's size. So Image is expected to
                 ' hold only the trimmed area, with TrimRect.X and Y giving its place in the
                 ' document.
@@ -748,6 +752,8 @@ Public Class frmMain
         Try
             writer = New StreamWriter(mohoFile, False)
         Catch ex As Exception
+            ProgressBar1.Visible = False
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
             Return False
         End Try
 
@@ -890,7 +896,7 @@ Public Class frmMain
                 tx = -numDocWidth.Value / numDocHeight.Value + (bmp.TrimRect.Width / numDocHeight.Value) + (2.0 * (bmp.TrimRect.X + offset_x)) / numDocHeight.Value
                 ty = 1.0 - (bmp.TrimRect.Height / numDocHeight.Value) - (2.0 * (bmp.TrimRect.Y + offset_y) / numDocHeight.Value)
 
-                writer.WriteLine(vbTab & vbTab & vbTab & vbTab & "0 1 0.1 0.5 " & tx.ToString & " " & ty.ToString & " 0")
+                writer.WriteLine(vbTab & vbTab & vbTab & vbTab & "0 1 0.1 0.5 " & tx.ToString(Globalization.CultureInfo.InvariantCulture) & " " & ty.ToString(Globalization.CultureInfo.InvariantCulture) & " 0")
                 writer.WriteLine(vbTab & vbTab & "]")
                 writer.WriteLine(vbTab & vbTab & "### layer effects")
                 If bmp.Opacity < 100 Then
@@ -898,7 +904,7 @@ Public Class frmMain
                     writer.WriteLine(vbTab & vbTab & "[")
                     writer.WriteLine(vbTab & vbTab & vbTab & "keys 1")
                     ' Written only below 100; opacity 50.2 is written as "0.50".
-                    writer.WriteLine(vbTab & vbTab & vbTab & vbTab & "0 1 0.1 0.5 " & (bmp.Opacity / 100).ToString("0.00"))
+                    writer.WriteLine(vbTab & vbTab & vbTab & vbTab & "0 1 0.1 0.5 " & (bmp.Opacity / 100).ToString("0.00", Globalization.CultureInfo.InvariantCulture))
                     writer.WriteLine(vbTab & vbTab & "]")
                 End If
                 writer.WriteLine(vbTab & vbTab & "### image layer values")
@@ -910,7 +916,7 @@ Public Class frmMain
                 Dim w As Single = CType(2.0 * bmp.TrimRect.Width / numDocHeight.Value, Single)
                 Dim h As Single = CType(2.0 * bmp.TrimRect.Height / numDocHeight.Value, Single)
                 writer.WriteLine(vbTab & vbTab & "avi_alpha false")
-                writer.WriteLine(vbTab & vbTab & "shape " & w.ToString & " " & h.ToString)
+                writer.WriteLine(vbTab & vbTab & "shape " & w.ToString(Globalization.CultureInfo.InvariantCulture) & " " & h.ToString(Globalization.CultureInfo.InvariantCulture))
                 writer.WriteLine(vbTab & "}")
                 writer.WriteLine("")
                 ProgressBar1.Value += 1
@@ -1006,6 +1012,9 @@ Public Class frmMain
     Private Sub btnReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
         If MsgBox("Reset it?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2) = MsgBoxResult.No Then Return
 
+        For Each bmp As CBmp In Pics.Values
+            If bmp.Image IsNot Nothing Then bmp.Image.Dispose()
+        Next
         ' Clearing the bound table empties the grid. Setting the size boxes to 0 raises
         ' ValueChanged, which hides the preview.
         Pics.Clear()

@@ -182,19 +182,27 @@ Public Class FormTests
         Run("mnuDelete_Click", Grid, EventArgs.Empty)
         Assert.Equal("head upper lower body", String.Join(" ", Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("Layer").Value)))
     End Sub
-    <Fact>
-    Public Sub ResetAllClearsTheRowsAndTheSizeOnYes()
-        Drop("block.png")
-        ' Answers the "Reset it?" box, which runs modal, with its Yes button.
+    ''' <summary>Runs act and clicks the button named text on the modal box that it shows; returns whether one showed.</summary>
+    Private Function Answer(ByVal text As String, ByVal act As Action) As Boolean
+        Dim shown As Boolean = False
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
-                               For Each b As Button In Application.OpenForms.Cast(Of Form).SelectMany(Function(frm) frm.Controls.OfType(Of Button)).Where(Function(c) c.Text = "Yes").ToList()
+                               For Each b As Button In Application.OpenForms.Cast(Of Form).SelectMany(Function(frm) frm.Controls.OfType(Of Button)).Where(Function(c) c.Text = text).ToList()
                                    t.Stop()
+                                   shown = True
                                    b.PerformClick()
                                Next
                            End Sub
         t.Start()
-        Run("btnReset_Click", f, EventArgs.Empty)
+        act()
+        t.Stop()
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub ResetAllClearsTheRowsAndTheSizeOnYes()
+        Drop("block.png")
+        Assert.True(Answer("Yes", Sub() Run("btnReset_Click", f, EventArgs.Empty)))
         Assert.Equal(0, Grid.Rows.Count)
         Assert.Equal(0D, Ctl(Of NumericUpDown)("numDocWidth").Value)
         Assert.False(Ctl(Of Button)("btnSave").Enabled)
@@ -202,7 +210,11 @@ Public Class FormTests
     ''' <summary>Saves through SaveMoho into a new folder; returns the project's non-blank lines, trimmed, joined by "|".</summary>
     Private Function Save(ByVal dir As String, ByVal name As String) As String
         Directory.CreateDirectory(dir)
+        ' Numbers are written with a point even where the culture uses a comma.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Run("SaveMoho", Path.Combine(dir, name))
+        Threading.Thread.CurrentThread.CurrentCulture = culture
         Return String.Join("|", File.ReadAllLines(Path.Combine(dir, name)).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
     End Function
 
@@ -219,6 +231,8 @@ Public Class FormTests
             Assert.Equal(New Size(10, 8), png.Size)
         End Using
         Assert.True(File.Exists(Path.Combine(dir, "scene", "ramp.png")))
+        ' A project file that can't be written is reported.
+        Assert.True(Answer("OK", Sub() Run("SaveMoho", Path.Combine(dir, "missing", "scene.anme"))))
         Directory.Delete(dir, True)
     End Sub
 
@@ -228,7 +242,7 @@ Public Class FormTests
         Grid.Rows(1).Cells("Type").Value = "Switch"
         Dim dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Assert.Matches("name ""body"".*\|layer_type 5\|\{\|name ""arm""\|.*name ""lower""\|visible false\|.*" &
-                       "name ""upper""\|blend_mode 1\|.*\|alpha\|\[\|keys 1\|0 1 0.1 0.5 0.50\|.*\|\}\|\}\|layer_type 2\|\{\|name ""head""",
+                       "name ""upper""\|blend_mode 1\|.*\|alpha\|\[\|keys 1\|0 1 0\.1 0\.5 0\.50\|.*\|\}\|\}\|layer_type 2\|\{\|name ""head""",
                        Save(dir, "rig.anme"))
         Assert.Equal(4, Directory.GetFiles(Path.Combine(dir, "rig")).Length)
         Directory.Delete(dir, True)
