@@ -28,8 +28,8 @@ Public Class frmMain
     Private Path As String = ""
 
     ''' <summary>
-    ''' Index of each column as created in frmMain_Load. Code elsewhere also uses these indices as
-    ''' literals (Cells(1), Cells(14) and so on), so the column order must stay in step.
+    ''' Index of each column as created in frmMain_Load. Cells and columns are reached by these
+    ''' indices, so the column order must stay in step.
     ''' </summary>
     Private Const CELL_Key As Integer = 0
     Private Const CELL_Visible As Integer = 1
@@ -113,25 +113,25 @@ Public Class frmMain
             .AllowDrop = True
             .RowHeadersVisible = False
 
-            .Columns(0).Name = "Key"
+            .Columns(CELL_Key).Name = "Key"
             .Columns("Key").Visible = False
-            .Columns(1).Name = "Visible"
-            .Columns(2).Name = "Type"
-            .Columns(3).Name = "Num"
-            .Columns(4).Name = "File"
-            .Columns(5).Name = "Level"
-            .Columns(6).Name = "Layer"
-            .Columns(7).Name = "Blend"
-            .Columns(8).Name = "Opacity"
+            .Columns(CELL_Visible).Name = "Visible"
+            .Columns(CELL_Type).Name = "Type"
+            .Columns(CELL_Num).Name = "Num"
+            .Columns(CELL_File).Name = "File"
+            .Columns(CELL_Level).Name = "Level"
+            .Columns(CELL_Layer).Name = "Layer"
+            .Columns(CELL_Blend).Name = "Blend"
+            .Columns(CELL_Opacity).Name = "Opacity"
             ' Opacity is shown without decimals: 50.2 shows as 50.
             .Columns("Opacity").DefaultCellStyle.Format = "0"
-            .Columns(9).Name = "X"
-            .Columns(10).Name = "Y"
-            .Columns(11).Name = "Width"
-            .Columns(12).Name = "Height"
-            .Columns(13).Name = "Source"
-            .Columns(14).Name = "Offset.X"
-            .Columns(15).Name = "Offset.Y"
+            .Columns(CELL_X).Name = "X"
+            .Columns(CELL_Y).Name = "Y"
+            .Columns(CELL_Width).Name = "Width"
+            .Columns(CELL_Height).Name = "Height"
+            .Columns(CELL_Source).Name = "Source"
+            .Columns(CELL_OffsetX).Name = "Offset.X"
+            .Columns(CELL_OffsetY).Name = "Offset.Y"
 
             Dim col As New DataGridViewComboBoxColumn
             col.Items.Add("-")
@@ -140,7 +140,7 @@ Public Class frmMain
             col.Items.Add("Switch")
             col.DataPropertyName = "Type"
             ' Inserting the combo column at Type's index before removing the text column keeps
-            ' Type at index 2, so Cells(2) and the CELL_ constants still match. The name is set
+            ' Type at index 2, so CELL_Type still matches. The name is set
             ' only after Remove, so that Remove("Type") finds the old column rather than the new
             ' one.
             .Columns.Insert(.Columns("Type").Index, col)
@@ -149,7 +149,7 @@ Public Class frmMain
 
             ' Rows are sorted by Num, and that row order is both the paint order and the export
             ' order.
-            .Sort(.Columns(3), System.ComponentModel.ListSortDirection.Ascending)
+            .Sort(.Columns(CELL_Num), System.ComponentModel.ListSortDirection.Ascending)
             .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells
             .AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.DisplayedCells
 
@@ -159,11 +159,11 @@ Public Class frmMain
 
     Private Sub dgvPics_CellBeginEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles dgvPics.CellBeginEdit
         Try
-            Dim s As String = CStr(dgvPics.Rows(e.RowIndex).Cells(5).Value)
+            Dim s As String = CStr(dgvPics.Rows(e.RowIndex).Cells(CELL_Level).Value)
 
             ' Only Visible can be edited, plus Type on rows whose Level text contains ">". Every
             ' other edit is cancelled here, even though the grid is not read-only.
-            If e.ColumnIndex = 1 Or (e.ColumnIndex = 2 And (s.Contains(">"))) Then
+            If e.ColumnIndex = CELL_Visible Or (e.ColumnIndex = CELL_Type And (s.Contains(">"))) Then
                 e.Cancel = False
             Else
                 e.Cancel = True
@@ -176,9 +176,9 @@ Public Class frmMain
 
     Private Sub gridDir_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgvPics.CellClick
         Try
-            Dim s As String = CStr(dgvPics.Rows(e.RowIndex).Cells(5).Value)
+            Dim s As String = CStr(dgvPics.Rows(e.RowIndex).Cells(CELL_Level).Value)
 
-            If e.ColumnIndex = 1 Or (e.ColumnIndex = 2 And s.Contains(">")) Then
+            If e.ColumnIndex = CELL_Visible Or (e.ColumnIndex = CELL_Type And s.Contains(">")) Then
                 dgvPics.CommitEdit(DataGridViewDataErrorContexts.Commit)
                 pnlPics.Refresh()
             End If
@@ -313,18 +313,18 @@ Public Class frmMain
             .SuspendLayout()
 
             For Each r As DataGridViewRow In Me.dgvPics.Rows
-                Dim s As String = CStr(r.Cells(5).Value)
+                Dim s As String = CStr(r.Cells(CELL_Level).Value)
 
                 If s.Contains(">") Then
-                    r.Cells(2).Style.BackColor = Color.White
-                    r.Cells(5).Style.ForeColor = Color.Blue
-                    r.Cells(6).Style.ForeColor = Color.Blue
+                    r.Cells(CELL_Type).Style.BackColor = Color.White
+                    r.Cells(CELL_Level).Style.ForeColor = Color.Blue
+                    r.Cells(CELL_Layer).Style.ForeColor = Color.Blue
                 ElseIf s.Contains("<") Then
-                    r.Cells(2).Style.BackColor = Color.Gray
-                    r.Cells(5).Style.ForeColor = Color.Red
-                    r.Cells(6).Style.ForeColor = Color.Red
+                    r.Cells(CELL_Type).Style.BackColor = Color.Gray
+                    r.Cells(CELL_Level).Style.ForeColor = Color.Red
+                    r.Cells(CELL_Layer).Style.ForeColor = Color.Red
                 Else
-                    r.Cells(2).Style.BackColor = Color.LightGray
+                    r.Cells(CELL_Type).Style.BackColor = Color.LightGray
                 End If
             Next
 
@@ -469,7 +469,7 @@ Public Class frmMain
     Private Function SerchGridKey(ByVal key As String) As DataGridViewRow
         Dim r As DataGridViewRow
         For Each r In dgvPics.Rows
-            If LCase(r.Cells(0).Value) = LCase(key) Then
+            If LCase(r.Cells(CELL_Key).Value) = LCase(key) Then
                 Return r
             End If
         Next
@@ -516,7 +516,7 @@ Public Class frmMain
         SFileDlg.Filter = "Project file(*.anme)|*.anme|Project file(*.moho)|*.moho"
         ' The suggested name is row 0's File cell plus ".anme". Both filters get the same text
         ' format.
-        SFileDlg.FileName = dgvPics.Rows(0).Cells(4).Value & ".anme"
+        SFileDlg.FileName = dgvPics.Rows(0).Cells(CELL_File).Value & ".anme"
 
         If SFileDlg.ShowDialog(Me) = DialogResult.OK Then
             SaveMoho(SFileDlg.FileName)
@@ -578,17 +578,17 @@ Public Class frmMain
         ' grid's row order therefore sets the stacking order.
         For i As Integer = Me.dgvPics.Rows.Count - 1 To 0 Step -1
             Dim r As DataGridViewRow = Me.dgvPics.Rows(i)
-            Dim key As String = CType(r.Cells(0).Value, String)
+            Dim key As String = CType(r.Cells(CELL_Key).Value, String)
             If Pics.ContainsKey(key) = False Then Continue For
 
             Dim bmp As CBmp = CType(Pics(key), CBmp)
             If bmp.Image Is Nothing Then Continue For
             If bmp.Image.Width = 0 Or bmp.Image.Height = 0 Then Continue For
-            Dim bVisible As Boolean = CType(r.Cells(1).Value, Boolean)
+            Dim bVisible As Boolean = CType(r.Cells(CELL_Visible).Value, Boolean)
             Dim op As Single = bmp.Opacity / 100
 
-            Dim offset_x As Integer = CType(dgvPics.Rows(i).Cells(14).Value, Integer)
-            Dim offset_y As Integer = CType(dgvPics.Rows(i).Cells(15).Value, Integer)
+            Dim offset_x As Integer = CType(dgvPics.Rows(i).Cells(CELL_OffsetX).Value, Integer)
+            Dim offset_y As Integer = CType(dgvPics.Rows(i).Cells(CELL_OffsetY).Value, Integer)
 
             cmv = New System.Drawing.Imaging.ColorMatrix
             cmv.Matrix00 = 1
@@ -653,7 +653,7 @@ Public Class frmMain
         If Me.dgvPics.SelectedRows.Count = 0 Then Return
 
         For Each r As DataGridViewRow In Me.dgvPics.SelectedRows
-            key = CType(r.Cells(0).Value, String)
+            key = CType(r.Cells(CELL_Key).Value, String)
             If (Pics.ContainsKey(key) = False) Then Continue For
             Dim bmp As CBmp = CType(Pics.Item(key), CBmp)
             If bmp.Image IsNot Nothing Then bmp.Image.Dispose()
@@ -673,8 +673,8 @@ Public Class frmMain
         If Me.dgvPics.SelectedRows.Count = 0 Then Return
 
         For Each r As DataGridViewRow In Me.dgvPics.SelectedRows
-            r.Cells(14).Value = 0
-            r.Cells(15).Value = 0
+            r.Cells(CELL_OffsetX).Value = 0
+            r.Cells(CELL_OffsetY).Value = 0
         Next
         Me.picPics.Refresh()
     End Sub
@@ -791,7 +791,7 @@ Public Class frmMain
 
         For i As Integer = Me.dgvPics.Rows.Count - 1 To 0 Step -1
             Dim r As DataGridViewRow = Me.dgvPics.Rows(i)
-            Dim key As String = CType(r.Cells(0).Value, String)
+            Dim key As String = CType(r.Cells(CELL_Key).Value, String)
             If Pics.ContainsKey(key) = False Then Continue For
 
             Dim bmp As CBmp = CType(Pics(key), CBmp)
@@ -805,14 +805,14 @@ Public Class frmMain
                 ' (layer_type 3).
                 For ii As Integer = i - 1 To 0 Step -1
                     Dim r2 As DataGridViewRow = Me.dgvPics.Rows(ii)
-                    Dim key2 As String = CType(r2.Cells(0).Value, String)
+                    Dim key2 As String = CType(r2.Cells(CELL_Key).Value, String)
                     If Pics.ContainsKey(key2) = False Then Continue For
                     Dim bmp2 As CBmp = CType(Pics(key2), CBmp)
                     If bmp2.SetType = eSetType.setin Then
                         If bmp2.Level = bmp.Level + 1 Then
                             name = bmp2.Layer
-                            [Type] = CType(r2.Cells(2).Value, String)
-                            visible = CType(r2.Cells(1).Value, Boolean)
+                            [Type] = CType(r2.Cells(CELL_Type).Value, String)
+                            visible = CType(r2.Cells(CELL_Visible).Value, Boolean)
                             Exit For
                         End If
                     End If
@@ -835,8 +835,8 @@ Public Class frmMain
             Else
                 If bmp.Image Is Nothing Then Continue For
                 If bmp.Image.Width = 0 Or bmp.Image.Height = 0 Then Continue For
-                Dim offset_x As Integer = CType(dgvPics.Rows(i).Cells(14).Value, Integer)
-                Dim offset_y As Integer = CType(dgvPics.Rows(i).Cells(15).Value, Integer)
+                Dim offset_x As Integer = CType(dgvPics.Rows(i).Cells(CELL_OffsetX).Value, Integer)
+                Dim offset_y As Integer = CType(dgvPics.Rows(i).Cells(CELL_OffsetY).Value, Integer)
 
                 Dim m As Integer = 1
                 Dim tmp As String
@@ -864,7 +864,7 @@ Public Class frmMain
                 Else
                     writer.WriteLine(vbTab & vbTab & "name """ & bmp.Layer & """")
                 End If
-                If r.Cells(1).Value = False Then
+                If r.Cells(CELL_Visible).Value = False Then
                     writer.WriteLine(vbTab & vbTab & "visible false")
                 End If
 
@@ -999,8 +999,8 @@ Public Class frmMain
             ' Adds the movement since the last event to every selected row's offset, so all
             ' selected layers move together. ox and oy are then updated so each delta is applied
             ' only once.
-            r.Cells(14).Value += e.X - ox
-            r.Cells(15).Value += e.Y - oy
+            r.Cells(CELL_OffsetX).Value += e.X - ox
+            r.Cells(CELL_OffsetY).Value += e.Y - oy
         Next
         ox = e.X
         oy = e.Y
