@@ -174,7 +174,7 @@ Public Class frmMain
         End Try
     End Sub
 
-    Private Sub gridDir_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgvPics.CellClick
+    Private Sub dgvPics_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgvPics.CellClick
         Try
             Dim s As String = CStr(dgvPics.Rows(e.RowIndex).Cells(CELL_Level).Value)
 
@@ -969,10 +969,10 @@ Public Class frmMain
         Return True
     End Function
 
-    Public Shared Function GetEncoderInfo(ByVal mineType As String) As ImageCodecInfo
+    Public Shared Function GetEncoderInfo(ByVal mimeType As String) As ImageCodecInfo
         Dim codec As ImageCodecInfo
         For Each codec In ImageCodecInfo.GetImageEncoders()
-            If codec.MimeType = mineType Then
+            If codec.MimeType = mimeType Then
                 Return codec
             End If
         Next codec
