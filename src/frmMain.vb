@@ -60,9 +60,6 @@ Public Class frmMain
 
 #Region "Load"
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim doc As Endogine.Codecs.Photoshop.Document
-        doc = New Endogine.Codecs.Photoshop.Document
-
         SerialNum = 0
         numDocWidth.Value = 0
         numDocHeight.Value = 0
@@ -259,20 +256,16 @@ Public Class frmMain
     End Sub
 
     Private Sub _DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles dgvPics.DragEnter, pnlPics.DragEnter, picPics.DragEnter
-        Dim Value As DragDropEffects
-
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
-            Value = DragDropEffects.Copy
+            e.Effect = DragDropEffects.Copy
         Else
-            Value = DragDropEffects.None
+            e.Effect = DragDropEffects.None
         End If
-        e.Effect = Value
     End Sub
 
     Private Sub _DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dgvPics.DragDrop, pnlPics.DragDrop, picPics.DragDrop
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        Dim buff As Object = e.Data.GetData(DataFormats.FileDrop, False)
-        Dim xs As String() = CType(buff, String())
+        Dim xs As String() = CType(e.Data.GetData(DataFormats.FileDrop, False), String())
         Dim x As String
 
         With Me.dgvPics
@@ -496,7 +489,7 @@ Public Class frmMain
         ' Save and Reset are enabled only here, and only with at least one image and a nonzero
         ' width and height. So SaveMoho never divides by a zero height when reached through the
         ' Save button.
-        If Pics.Count = 0 OrElse Convert.ToDouble(numDocWidth.Value) = 0 Or Convert.ToDouble(numDocHeight.Value) = 0 Then
+        If Pics.Count = 0 OrElse numDocWidth.Value = 0 Or numDocHeight.Value = 0 Then
             picPics.Visible = False
             btnSave.Enabled = False
             btnReset.Enabled = False
@@ -528,8 +521,7 @@ Public Class frmMain
 #Region "Image resize"
     Private Function ReadBitmap(ByVal [filename] As String) As Bitmap
         Try
-            Dim f As New Bitmap([filename])
-            Return (f)
+            Return New Bitmap([filename])
         Catch ex As Exception
             Return Nothing
         End Try

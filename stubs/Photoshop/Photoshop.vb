@@ -22,9 +22,6 @@ Namespace Endogine.Codecs.Photoshop
         Public Layers As New List(Of Layer)
         Public GlobalImage As New ImageData
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal path As String)
             Using r As New BinaryReader(File.OpenRead(path))
                 r.ReadBytes(12) ' signature, version, reserved
